@@ -245,7 +245,7 @@ Module Derp_Me_Up_Captain
             TempLen = Len(My.Application.Info.DirectoryPath) + 1
 
             For index = 0 To CheckMe.Folder_Count - 1
-                subFolder = CheckMe.Item(index)
+                subFolder = CheckMe.SubFolders(index)
 
                 ThisFolder = New Scripting.Folder(subFolder)
 

@@ -132,7 +132,7 @@ Module mdlReleaseIntegrity
 112:        For y = 0 To whichFolder.Folder_Count - 1
                 ' Custom Modules folders are skipped entirely. VB And does not short-circuit, so
                 ' every subfolder is still scanned and logged after an earlier failure.
-                tempFolder = New Scripting.Folder(whichFolder.Item(y))
+                tempFolder = New Scripting.Folder(whichFolder.SubFolders(y))
 114:            If Not strEquals(tempFolder.Name, "Custom Modules") Then
 116:                T_Integrity = T_Integrity And checkFolderIntegrity(tempFolder, RelativePath & tempFolder.Name + "\")
                 End If

@@ -1,0 +1,129 @@
+Imports System.IO
+Imports Xunit
+
+' Runs share the temp folder's name and PrevInstance sees every TheSweeper, so one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' A fresh copy of the built program folder (the release folder that a run checks), and a run of
+''' TheSweeper in it, started as a user starts it: mono with MONO_IOMAP=all on the Xvfb display.
+''' Its own TMPDIR keeps the temp folder that the program makes apart from other runs.
+''' </summary>
+Public Class SweeperRun
+    Implements IDisposable
+
+    Public Shared ReadOnly AppFolder As String = FindAppFolder()
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "sweeper-" & Guid.NewGuid.ToString("N"))
+    Public ReadOnly Folder As String = Path.Combine(Root, "release")
+    Public ReadOnly TempDir As String = Path.Combine(Root, "tmp")
+    Private Runner As Process
+
+    Public Sub New()
+        Directory.CreateDirectory(TempDir)
+        ' What a start in app/ itself left there (log, settings, switches) is not copied.
+        For Each Source As String In Directory.GetFiles(AppFolder, "*", SearchOption.AllDirectories)
+            If {"Sweeper.log", "Autopatcher.ini", "arguments"}.Contains(Path.GetFileName(Source)) Then Continue For
+            Dim Target As String = Path.Combine(Folder, Path.GetRelativePath(AppFolder, Source))
+            Directory.CreateDirectory(Path.GetDirectoryName(Target))
+            File.Copy(Source, Target)
+        Next
+    End Sub
+
+    Private Shared Function FindAppFolder() As String
+        Dim Here As String = AppContext.BaseDirectory
+        Do Until File.Exists(Path.Combine(Here, "app", "TheSweeper.exe"))
+            Here = Path.GetDirectoryName(Here)
+            If Here Is Nothing Then Throw New FileNotFoundException("Build the program first: app/TheSweeper.exe")
+        Loop
+        Return Path.Combine(Here, "app")
+    End Function
+
+    ''' <summary>Writes a file under the release folder, its folders made as needed.</summary>
+    Public Function Place(ByVal RelativePath As String, ByVal Content As String) As String
+        Dim Target As String = Path.Combine(Folder, RelativePath)
+        Directory.CreateDirectory(Path.GetDirectoryName(Target))
+        File.WriteAllText(Target, Content)
+        Return Target
+    End Function
+
+    Public Sub Start(ByVal ParamArray Switches() As String)
+        Dim StartInfo As New ProcessStartInfo("mono", "TheSweeper.exe " & String.Join(" ", Switches))
+        StartInfo.WorkingDirectory = Folder
+        StartInfo.UseShellExecute = False
+        StartInfo.RedirectStandardOutput = True
+        StartInfo.Environment("MONO_IOMAP") = "all"
+        StartInfo.Environment("TMPDIR") = TempDir
+        Runner = Process.Start(StartInfo)
+        Runner.BeginOutputReadLine()
+    End Sub
+
+    ''' <summary>Waits for the program to end by itself; past the time limit it is killed and the test fails.</summary>
+    Public Function WaitForExit(Optional ByVal Seconds As Integer = 60) As String
+        If Not Runner.WaitForExit(Seconds * 1000) Then
+            Runner.Kill(True)
+            Assert.Fail("TheSweeper did not end within " & Seconds & " s. Log:" & vbLf & Log())
+        End If
+        Return Log()
+    End Function
+
+    Public Function Log() As String
+        Dim LogFile As String = Path.Combine(Folder, "Sweeper.log")
+        If Not File.Exists(LogFile) Then Return ""
+        Using Reader As New StreamReader(New FileStream(LogFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            Return Reader.ReadToEnd()
+        End Using
+    End Function
+
+    ''' <summary>Waits until the log holds the text; past the time limit the run is killed and the test fails.</summary>
+    Public Function WaitForLog(ByVal Text As String, Optional ByVal Seconds As Integer = 60) As String
+        Dim Limit As Date = Now.AddSeconds(Seconds)
+        Do Until Log().Contains(Text)
+            If Now > Limit OrElse Runner.HasExited Then
+                If Not Runner.HasExited Then Runner.Kill(True)
+                Assert.Fail("The log never showed '" & Text & "'. Log:" & vbLf & Log())
+            End If
+            Threading.Thread.Sleep(200)
+        Loop
+        Return Log()
+    End Function
+
+    ''' <summary>The id of the program's visible window whose title starts with Title, waited for.</summary>
+    Public Function WaitForWindow(ByVal Title As String, Optional ByVal Seconds As Integer = 60) As String
+        Dim Limit As Date = Now.AddSeconds(Seconds)
+        Do
+            Dim Found As String = Xdotool("search --onlyvisible --pid " & Runner.Id & " --name ""^" & Title & """").Trim()
+            If Found <> "" Then Return Found.Split(CChar(vbLf)).Last()
+            If Now > Limit OrElse Runner.HasExited Then
+                If Not Runner.HasExited Then Runner.Kill(True)
+                Assert.Fail("No window '" & Title & "' was shown. Log:" & vbLf & Log())
+            End If
+            Threading.Thread.Sleep(200)
+        Loop
+    End Function
+
+    ''' <summary>Gives the window the keyboard, then types the keys, as a user would.</summary>
+    Public Sub PressKeys(ByVal Window As String, ByVal Keys As String)
+        Xdotool("windowactivate --sync " & Window)
+        Threading.Thread.Sleep(300)
+        Xdotool("key --delay 100 " & Keys)
+    End Sub
+
+    Public Shared Function Xdotool(ByVal Arguments As String) As String
+        Dim StartInfo As New ProcessStartInfo("xdotool", Arguments)
+        StartInfo.UseShellExecute = False
+        StartInfo.RedirectStandardOutput = True
+        StartInfo.RedirectStandardError = True
+        Using Tool As Process = Process.Start(StartInfo)
+            Dim Output As String = Tool.StandardOutput.ReadToEnd()
+            Tool.WaitForExit()
+            Return Output
+        End Using
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Runner IsNot Nothing AndAlso Not Runner.HasExited Then Runner.Kill(True)
+        Runner?.WaitForExit()
+        Directory.Delete(Root, True)
+    End Sub
+
+End Class
