@@ -101,6 +101,12 @@ Public Class SweeperRun
         Loop
     End Function
 
+    ''' <summary>The window's inner width and height, as the X server has them.</summary>
+    Public Shared Function WindowSize(ByVal Window As String) As (Width As Integer, Height As Integer)
+        Dim Geometry() As String = Xdotool("getwindowgeometry " & Window).Split("Geometry: ")(1).Trim().Split("x"c)
+        Return (CInt(Geometry(0)), CInt(Geometry(1)))
+    End Function
+
     ''' <summary>Gives the window the keyboard, then types the keys, as a user would.</summary>
     Public Sub PressKeys(ByVal Window As String, ByVal Keys As String)
         Xdotool("windowactivate --sync " & Window)
