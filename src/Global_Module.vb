@@ -249,8 +249,8 @@ Module mdlUnicode
 
     'DLL declarations for calling code page conversion routines
     Private Declare Function GetACP Lib "kernel32" () As Integer
-    Private Declare Function MultiByteToWideChar Lib "kernel32" (ByVal CodePage As Integer, ByVal dwFlags As Integer, ByVal lpMultiByteStr As Integer, ByVal cchMultiByte As Integer, ByVal lpWideCharStr As Integer, ByVal cchWideChar As Integer) As Integer
-    Private Declare Function WideCharToMultiByte Lib "kernel32" (ByVal CodePage As Integer, ByVal dwFlags As Integer, ByVal lpWideCharStr As Integer, ByVal cchWideChar As Integer, ByVal lpMultiByteStr As Integer, ByVal cchMultiByte As Integer, ByVal lpDefaultChar As Integer, ByRef lpUsedDefaultChar As Integer) As Integer
+    Private Declare Function MultiByteToWideChar Lib "kernel32" (ByVal CodePage As Integer, ByVal dwFlags As Integer, ByVal lpMultiByteStr As IntPtr, ByVal cchMultiByte As Integer, ByVal lpWideCharStr As IntPtr, ByVal cchWideChar As Integer) As Integer
+    Private Declare Function WideCharToMultiByte Lib "kernel32" (ByVal CodePage As Integer, ByVal dwFlags As Integer, ByVal lpWideCharStr As IntPtr, ByVal cchWideChar As Integer, ByVal lpMultiByteStr As IntPtr, ByVal cchMultiByte As Integer, ByVal lpDefaultChar As IntPtr, ByRef lpUsedDefaultChar As Integer) As Integer
 
     Private Function AToW( _
     ByVal st As String, _
@@ -259,8 +259,8 @@ Module mdlUnicode
         ' Does ANSI to Unicode Conversion
         Dim lLen As Integer
         Dim lRet As Integer
-        Dim pst As Integer
-        Dim pRet As Integer
+        Dim pst As IntPtr
+        Dim pRet As IntPtr
 
         ' A code page of -1 means the current system ANSI code page.
         If cpg = -1 Then cpg = GetACP()
@@ -299,8 +299,8 @@ Module mdlUnicode
         ' Does Unicode to ANSI conversion.
         Dim lLen As Integer
         Dim lRet As Integer
-        Dim pst As Integer
-        Dim pRet As Integer
+        Dim pst As IntPtr
+        Dim pRet As IntPtr
 
         ' A code page of -1 means the current system ANSI code page.
         If (cpg = -1) Then cpg = GetACP()
@@ -547,7 +547,7 @@ Public Module Scripting
 100:            If (FSO.FolderExists((APath)) = True) Then
 
                     ' Relative paths and forward slashes are normalised before the name is cut.
-                    ' The Name is the text after the last backslash: for "C:\Temp\Logs" InStrRev
+                    ' The Name is the text after the last "\" or "/": for "C:\Temp\Logs" InStrRev
                     ' gives 8 and Substring(8) gives "Logs". A root such as "C:\" gives an empty
                     ' Name.
                     APath = System.IO.Path.GetFullPath((APath))
@@ -555,7 +555,7 @@ Public Module Scripting
                     ThePath = APath
 102:                Me.Drive = New Scripting.Drive((APath))
 
-104:                DirSlash = InStrRev((APath), "\", , CompareMethod.Text)
+104:                DirSlash = Math.Max(InStrRev((APath), "\", , CompareMethod.Text), InStrRev((APath), "/"))
 
 106:                TheName = ThePath.Substring(DirSlash)
 
@@ -612,7 +612,7 @@ Public Module Scripting
         Sub New(ByVal APath As String)
             Dim DirSlash As Integer
             If (IO.File.Exists((APath)) = True) Then
-                DirSlash = InStrRev((APath), "\")
+                DirSlash = Math.Max(InStrRev((APath), "\"), InStrRev((APath), "/"))
                 Name = APath.Substring(DirSlash)
                 Path = APath
             End If
@@ -705,12 +705,12 @@ Public Module Scripting
         End Function
 
         ''' <summary>
-        ''' Keeps the trailing backslash: "C:\Temp\a.txt" gives "C:\Temp\". A path with no backslash
+        ''' Keeps the trailing separator ("\" or "/"): "C:\Temp\a.txt" gives "C:\Temp\". A path with no separator
         ''' gives "".
         ''' </summary>
         Function GetParrentFolder(ByVal Path As String) As String
             Dim DirSlash As Integer = 0 'to get to which No in the array is the file located
-            DirSlash = InStrRev(Path, "\", , CompareMethod.Text)
+            DirSlash = Math.Max(InStrRev(Path, "\", , CompareMethod.Text), InStrRev(Path, "/"))
             GetParrentFolder = Path.Substring(0, DirSlash)
         End Function
 
@@ -752,6 +752,8 @@ Public Module Scripting
                     ' has its last backslash at 11, and Remove(10) leaves "C:\Windows".
                     Case 0 '-> Windows Directory (parent of the System Directory)
 100:                    Folderx = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
+                        ' A host that reports no system folder gets the temp folder (as in case 2).
+                        If Folderx = "" Then Folderx = My.Computer.FileSystem.SpecialDirectories.Temp
 102:                    Firstly = InStrRev(Folderx, "\", , CompareMethod.Text)
 104:                    If (Firstly > 0) Then Folderx = Folderx.Remove(Firstly - 1)
 

@@ -201,7 +201,7 @@ Private Function HashFile(ByRef inFile As String, ByRef outHash() As Byte) As In
         'In this example, we are just creating one context for the purposes of the
         'demonstration.
 110:
-        If CryptAcquireContext(hProvider, Nothing, MS_DEF_PROV, 1, 0) = False Then
+        If CryptAcquireContext(hProvider, "", MS_DEF_PROV, 1, 0) = False Then
             'Since we did not specify CRYPT_NEWKEYSET, we will assume that failure
             'means that the key container does not yet exist.  Therefore, try again to
             'acquire the context, this time creating the new keyset!
