@@ -84,6 +84,37 @@ Public Class ScanTests
         End Using
     End Sub
 
+    Private Shared Function Findings(ByVal Log As String) As String
+        Return Log.Substring(Log.IndexOf("Performing Checks..."), Log.IndexOf("Files Scanned:") - Log.IndexOf("Performing Checks..."))
+    End Function
+
+    <Fact>
+    Public Sub APackedManifestGivesTheSameFindingsAsThePlainOne()
+        Using Run As New SweeperRun()
+            LayOutFaultyRelease(Run)
+            File.Delete(Path.Combine(Run.Folder, "addon.RTI"))
+            File.Delete(Path.Combine(Run.Folder, "good.RTI"))
+            Run.Start("/quiet", "/test", "/verbose")
+            Dim Plain As String = Findings(Run.WaitForExit())
+
+            Using Packer As Process = Process.Start(New ProcessStartInfo("7za", "a -bd base.RTIZ base.RTI") With {.WorkingDirectory = Run.Folder, .RedirectStandardOutput = True})
+                Packer.StandardOutput.ReadToEnd()
+                Packer.WaitForExit()
+            End Using
+            File.Delete(Path.Combine(Run.Folder, "base.RTI"))
+            Run.Start("/test", "/verbose")
+            Dim Log As String = Run.WaitForLog("Files Scanned:")
+
+            Assert.Contains("Extracting RTI: base.RTIZ" & vbLf & "Found RTI: base.RTIZ", Log)
+            Assert.Equal(Plain.Replace("(RTI:'base.RTI')", "(RTI:'base.RTIZ')"), Findings(Log))
+            Dim TempFolder As String = Path.Combine(Run.TempDir, "#AutoPatcher_Temp#")
+            Assert.Empty(Directory.GetFiles(TempFolder, "*.bat"))
+            Run.PressKeys(Run.WaitForWindow("Sweeper v"), "alt+F4")
+            Assert.Matches("\nSweeper Finsihed At [^\n]+\n$", Run.WaitForExit())
+            Assert.False(Directory.Exists(TempFolder))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub TheScanStopsWithoutSevenZipOrAModulesFolder()
         Using Run As New SweeperRun()

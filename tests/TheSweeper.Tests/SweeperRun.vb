@@ -47,6 +47,7 @@ Public Class SweeperRun
     End Function
 
     Public Sub Start(ByVal ParamArray Switches() As String)
+        File.Delete(Path.Combine(Folder, "Sweeper.log"))
         Dim StartInfo As New ProcessStartInfo("mono", "TheSweeper.exe " & String.Join(" ", Switches))
         StartInfo.WorkingDirectory = Folder
         StartInfo.UseShellExecute = False
