@@ -269,6 +269,8 @@ Module Derp_Me_Up_Captain
             Next index
 
 
+        ' Read again: the counts above were taken before the empty children were trimmed.
+        CheckMe = New Scripting.Folder(CheckMe.Path)
 112:        If CheckMe.File_Count = 0 And CheckMe.Folder_Count = 0 Then
 114:            IsDirEmptyCheck = True
             Else
@@ -301,6 +303,11 @@ Module Derp_Me_Up_Captain
         Dim instanceCount As Object
 
         instanceCount = System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)
+        ' Mono names every other process after its runtime (mono-sgen), not after the exe, so on
+        ' such a host the processes counted are those whose command line names this exe.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            instanceCount = System.Diagnostics.Process.GetProcesses().Where(Function(p) RunsThisExe(p.Id)).ToArray()
+        End If
 
         If UBound(instanceCount) > 0 Then
             PrevInstance = True
@@ -308,6 +315,16 @@ Module Derp_Me_Up_Captain
         End If
 
         Return False
+    End Function
+
+    Private Function RunsThisExe(ByVal ProcessId As Integer) As Boolean
+        Try
+            Return Split(IO.File.ReadAllText("/proc/" & ProcessId & "/cmdline"), vbNullChar) _
+                .Any(Function(Arg) IO.Path.GetFileName(Arg) = IO.Path.GetFileName(Application.ExecutablePath))
+        Catch ex As IO.IOException
+            ' The process ended while it was looked at.
+            Return False
+        End Try
     End Function
 
 
