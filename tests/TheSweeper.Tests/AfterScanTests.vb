@@ -21,11 +21,6 @@ Public Class AfterScanTests
             .OrderBy(Function(Entry) Entry, StringComparer.Ordinal).ToArray()
     End Function
 
-    Private Shared Sub Close(ByVal Run As SweeperRun)
-        Run.PressKeys(Run.WaitForWindow("Sweeper v"), "alt+F4")
-        Run.WaitForExit()
-    End Sub
-
     <Fact>
     Public Sub YesDeletesTheExtraFilesAndTheEmptyFoldersGoBottomUp()
         Using Run As New SweeperRun()
@@ -38,7 +33,7 @@ Public Class AfterScanTests
             Assert.Contains("Deleting File: extra.txt", Log)
             Assert.Contains("Empty Dir Trim: " & Path.Combine("..", "modules", "e1", "e2") & vbLf & "Empty Dir Trim: " & Path.Combine("..", "modules", "e1") & vbLf & "Done", Log)
             Assert.Equal({"modules", "modules/keep", "modules/keep/k.txt", "modules/m1", "modules/m1/a.txt", "translations"}, Contents(Run))
-            Close(Run)
+            Run.CloseWindow()
         End Using
     End Sub
 
@@ -53,7 +48,7 @@ Public Class AfterScanTests
             Assert.DoesNotContain("Deleting File", Log)
             Assert.True(File.Exists(Path.Combine(Run.Folder, "modules/m1/extra.txt")))
             Assert.True(File.Exists(Path.Combine(Run.Folder, "translations/extra.lng")))
-            Close(Run)
+            Run.CloseWindow()
         End Using
     End Sub
 
@@ -68,7 +63,7 @@ Public Class AfterScanTests
             Assert.Equal("", SweeperRun.Xdotool("search --onlyvisible --name ""^DELETE"""))
             Assert.Contains("-TEST- Empty Dir Trim: " & Path.Combine("..", "modules", "e1", "e2") & vbLf & "Done", Log)
             Assert.Equal(Before, Contents(Run))
-            Close(Run)
+            Run.CloseWindow()
         End Using
     End Sub
 

@@ -109,8 +109,7 @@ Public Class ScanTests
             Assert.Equal(Plain.Replace("(RTI:'base.RTI')", "(RTI:'base.RTIZ')"), Findings(Log))
             Dim TempFolder As String = Path.Combine(Run.TempDir, "#AutoPatcher_Temp#")
             Assert.Empty(Directory.GetFiles(TempFolder, "*.bat"))
-            Run.PressKeys(Run.WaitForWindow("Sweeper v"), "alt+F4")
-            Assert.Matches("\nSweeper Finsihed At [^\n]+\n$", Run.WaitForExit())
+            Assert.Matches("\nSweeper Finsihed At [^\n]+\n$", Run.CloseWindow())
             Assert.False(Directory.Exists(TempFolder))
         End Using
     End Sub

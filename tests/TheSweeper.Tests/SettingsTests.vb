@@ -9,20 +9,13 @@ Public Class SettingsTests
         Return SweeperRun.WindowSize(Run.WaitForWindow("Sweeper v"))
     End Function
 
-    ''' <summary>Closes the window once the scan is over (before it, the temp folder is not set yet).</summary>
-    Private Shared Sub Close(ByVal Run As SweeperRun)
-        Run.WaitForLog("Files Scanned:")
-        Run.PressKeys(Run.WaitForWindow("Sweeper v"), "alt+F4")
-        Run.WaitForExit()
-    End Sub
-
     <Fact>
     Public Sub TheSizeComesFromTheIniAndAResizeIsSavedBackInPlace()
         Using Run As New SweeperRun()
             Dim Ini As String = Path.Combine(Run.Folder, "Autopatcher.ini")
             ' With no ini the window has the default 630 x 217; the frame is the window manager's.
             Dim Plain = StartAndMeasure(Run)
-            Close(Run)
+            Run.CloseWindow()
 
             ' Sections and keys match whatever their case.
             File.WriteAllText(Ini, "; kept" & vbCrLf & "[FORM]" & vbCrLf & "sweepformwidth = 800" & vbCrLf & "SweepFormHeight=300" & vbCrLf & "[Other]" & vbCrLf & "Key=1" & vbCrLf)
@@ -34,7 +27,7 @@ Public Class SettingsTests
             Do Until File.ReadAllText(Ini).Contains("SweepFormWidth=830") And File.ReadAllText(Ini).Contains("SweepFormHeight=320") Or Now > Limit
                 Threading.Thread.Sleep(200)
             Loop
-            Close(Run)
+            Run.CloseWindow()
             Assert.Equal("; kept" & vbCrLf & "[FORM]" & vbCrLf & "SweepFormWidth=830" & vbCrLf & "SweepFormHeight=320" & vbCrLf & "[Other]" & vbCrLf & "Key=1" & vbCrLf, File.ReadAllText(Ini))
         End Using
     End Sub
@@ -43,11 +36,11 @@ Public Class SettingsTests
     Public Sub ANonNumericWidthKeepsTheDefault()
         Using Run As New SweeperRun()
             Dim Plain = StartAndMeasure(Run)
-            Close(Run)
+            Run.CloseWindow()
 
             File.WriteAllText(Path.Combine(Run.Folder, "Autopatcher.ini"), "[Form]" & vbCrLf & "SweepFormWidth=wide" & vbCrLf & "SweepFormHeight=300" & vbCrLf)
             Assert.Equal((Plain.Width, Plain.Height + 83), StartAndMeasure(Run))
-            Close(Run)
+            Run.CloseWindow()
         End Using
     End Sub
 

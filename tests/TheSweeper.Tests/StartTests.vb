@@ -16,9 +16,8 @@ Public Class StartTests
             Assert.StartsWith("Sweeper Has Started At ", Log)
             Assert.Contains("Version: " & Version.Major & "." & Version.Minor & "." & Version.Revision, Log)
 
-            Run.WaitForLog("Files Scanned:")
-            Run.PressKeys(Window, "alt+F4")
-            Assert.Contains("Sweeper Finsihed At", Run.WaitForExit())
+            Assert.Matches("\nSweeper Finsihed At [^\n]+\n$", Run.CloseWindow())
+            Assert.False(Directory.Exists(Path.Combine(Run.TempDir, "#AutoPatcher_Temp#")))
         End Using
     End Sub
 

@@ -102,6 +102,16 @@ Public Class SweeperRun
         Loop
     End Function
 
+    ''' <summary>
+    ''' Once the scan is over (before it the temp folder is not set yet), closes the window as a
+    ''' user does (Alt+F4) and waits for the program to end; returns the log.
+    ''' </summary>
+    Public Function CloseWindow() As String
+        WaitForLog("Files Scanned:")
+        PressKeys(WaitForWindow("Sweeper v"), "alt+F4")
+        Return WaitForExit()
+    End Function
+
     ''' <summary>The window's inner width and height, as the X server has them.</summary>
     Public Shared Function WindowSize(ByVal Window As String) As (Width As Integer, Height As Integer)
         Dim Geometry() As String = Xdotool("getwindowgeometry " & Window).Split("Geometry: ")(1).Trim().Split("x"c)
