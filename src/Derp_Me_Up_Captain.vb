@@ -304,9 +304,11 @@ Module Derp_Me_Up_Captain
 
         instanceCount = System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)
         ' Mono names every other process after its runtime (mono-sgen), not after the exe, so on
-        ' such a host the processes counted are those whose command line names this exe.
+        ' such a host the runtime's processes whose command line names this exe are counted.
         If Environment.OSVersion.Platform = PlatformID.Unix Then
-            instanceCount = System.Diagnostics.Process.GetProcesses().Where(Function(p) RunsThisExe(p.Id)).ToArray()
+            Dim Current As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess
+            instanceCount = System.Diagnostics.Process.GetProcessesByName(IO.Path.GetFileNameWithoutExtension(Current.MainModule.FileName)) _
+                .Where(Function(p) p.Id <> Current.Id AndAlso RunsThisExe(p.Id)).Concat({Current}).ToArray()
         End If
 
         If UBound(instanceCount) > 0 Then
