@@ -23,10 +23,7 @@ Public Class SettingsTests
             Assert.Equal((Plain.Width + 170, Plain.Height + 83), Restored)
 
             SweeperRun.Xdotool("windowsize " & Run.WaitForWindow("Sweeper v") & " " & (Restored.Width + 30) & " " & (Restored.Height + 20))
-            Dim Limit As Date = Now.AddSeconds(20)
-            Do Until File.ReadAllText(Ini).Contains("SweepFormWidth=830") And File.ReadAllText(Ini).Contains("SweepFormHeight=320") Or Now > Limit
-                Threading.Thread.Sleep(200)
-            Loop
+            Run.WaitUntil(Function() File.ReadAllText(Ini).Contains("SweepFormHeight=320"), "The resize was not saved.")
             Run.CloseWindow()
             Assert.Equal("; kept" & vbCrLf & "[FORM]" & vbCrLf & "SweepFormWidth=830" & vbCrLf & "SweepFormHeight=320" & vbCrLf & "[Other]" & vbCrLf & "Key=1" & vbCrLf, File.ReadAllText(Ini))
         End Using

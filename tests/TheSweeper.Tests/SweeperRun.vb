@@ -75,31 +75,34 @@ Public Class SweeperRun
         End Using
     End Function
 
-    ''' <summary>Waits until the log holds the text; past the time limit the run is killed and the test fails.</summary>
-    Public Function WaitForLog(ByVal Text As String, Optional ByVal Seconds As Integer = 60) As String
+    ''' <summary>
+    ''' Checks until Done is true while the program runs; past the time limit, or once it has ended,
+    ''' the run is killed and the test fails with What and the log.
+    ''' </summary>
+    Public Sub WaitUntil(ByVal Done As Func(Of Boolean), ByVal What As String, Optional ByVal Seconds As Integer = 60)
         Dim Limit As Date = Now.AddSeconds(Seconds)
-        Do Until Log().Contains(Text)
+        Do Until Done()
             If Now > Limit OrElse Runner.HasExited Then
                 If Not Runner.HasExited Then Runner.Kill(True)
-                Assert.Fail("The log never showed '" & Text & "'. Log:" & vbLf & Log())
+                Assert.Fail(What & " Log:" & vbLf & Log())
             End If
             Threading.Thread.Sleep(200)
         Loop
+    End Sub
+
+    Public Function WaitForLog(ByVal Text As String) As String
+        WaitUntil(Function() Log().Contains(Text), "The log never showed '" & Text & "'.")
         Return Log()
     End Function
 
     ''' <summary>The id of the program's visible window whose title starts with Title, waited for.</summary>
-    Public Function WaitForWindow(ByVal Title As String, Optional ByVal Seconds As Integer = 60) As String
-        Dim Limit As Date = Now.AddSeconds(Seconds)
-        Do
-            Dim Found As String = Xdotool("search --onlyvisible --pid " & Runner.Id & " --name ""^" & Title & """").Trim()
-            If Found <> "" Then Return Found.Split(CChar(vbLf)).Last()
-            If Now > Limit OrElse Runner.HasExited Then
-                If Not Runner.HasExited Then Runner.Kill(True)
-                Assert.Fail("No window '" & Title & "' was shown. Log:" & vbLf & Log())
-            End If
-            Threading.Thread.Sleep(200)
-        Loop
+    Public Function WaitForWindow(ByVal Title As String) As String
+        Dim Found As String = ""
+        WaitUntil(Function()
+                      Found = Xdotool("search --onlyvisible --pid " & Runner.Id & " --name ""^" & Title & """").Trim()
+                      Return Found <> ""
+                  End Function, "No window '" & Title & "' was shown.")
+        Return Found.Split(CChar(vbLf)).Last()
     End Function
 
     ''' <summary>
