@@ -463,9 +463,9 @@ Module mdlReleaseIntegrity
                     Else
                         ' A missing file fails the release and marks its pack unofficial.
                         foundRti = False
+                        MissingFiles = True
+                        MissingFilesCount += 1
 142:                    If logVerboseLvl > 0 Then
-                            MissingFiles = True
-                            MissingFilesCount += 1
                             errMsg = ("UNOFFICIAL MISSING: File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')")
                             logMessage(errMsg, False)
                         End If

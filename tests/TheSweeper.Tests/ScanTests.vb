@@ -25,7 +25,7 @@ Public Class ScanTests
     End Sub
 
     <Fact>
-    Public Sub ACleanReleaseHasNoErrors()
+    Public Sub ACleanReleaseHasNoErrorsAndAMissingFileIsCounted()
         Using Run As New SweeperRun()
             Run.Place("modules/m1/a.txt", "alpha")
             Run.Place("translations/de.lng", "deutsch")
@@ -42,6 +42,13 @@ Public Class ScanTests
             Assert.Contains("No Errors To Report", Log)
             Assert.Contains("Files Scanned: 2", Log)
             Assert.False(Directory.Exists(Path.Combine(Run.TempDir, "#AutoPatcher_Temp#")))
+
+            ' A missing listed file is counted without /verbose too.
+            File.Delete(Path.Combine(Run.Folder, "translations/de.lng"))
+            Run.Start("/quiet", "/test")
+            Log = Run.WaitForExit()
+            Assert.Contains("Error Stats:" & vbLf & "Extra Files: 0" & vbLf & "Missing Files: 1" & vbLf, Log)
+            Assert.DoesNotContain("No Errors To Report", Log)
         End Using
     End Sub
 
