@@ -43,6 +43,7 @@ Module mdlCommandline
                     ' Line breaks and slashes both become spaces, so a file holding "/quiet/test"
                     ' or "quiet" and "test" on two lines yields the same words.
                     sString = Replace(sString, vbCrLf, " ")
+                    sString = Replace(sString, vbLf, " ")
                     sString = Replace(sString, "/", " ")
 
 114:                sCommand = Split(sString)

@@ -24,12 +24,13 @@ Public Class StartTests
     <Fact>
     Public Sub SwitchesComeFromTheArgumentsFileFirstThenTheCommandLine()
         Using Run As New SweeperRun()
-            Run.Place("arguments", "/verbose" & vbCrLf & "nosuchswitch")
+            ' Lines may end in CR LF or in LF alone.
+            Run.Place("arguments", "/verbose" & vbCrLf & "nosuchswitch" & vbLf & "/no_trim")
             Run.Start("/quiet", "/test")
             Dim Log As String = Run.WaitForExit()
 
             Assert.Contains("Detected (arguments) file. Reading...", Log)
-            Assert.Contains("Sweeper is running with the following arguments: verbose nosuchswitch quiet  test", Log)
+            Assert.Contains("Sweeper is running with the following arguments: verbose nosuchswitch no_trim quiet  test", Log)
             Assert.Contains("Running Silent", Log)
             Assert.Contains("TEST MODE", Log)
         End Using
