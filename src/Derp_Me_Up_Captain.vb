@@ -34,10 +34,11 @@ Module Derp_Me_Up_Captain
 116:
                 End If
 
-                ' Returns before the checks, the stats and the quiet-mode close below.
+                ' Returns before the checks and the stats, closing the form first in quiet mode.
                 If Not Scripting.FSO.FileExists(My.Application.Info.DirectoryPath & "\bin\7za.exe") Then
                     logMessage(" !! Can NOT find 7za.exe at: " & My.Application.Info.DirectoryPath & "\bin\7za.exe")
                     logMessage(" !! Please look into it.")
+                    If FLAG_Quiet Then frmSweep.Close()
                     Exit Sub
                 End If
                 '*************************
@@ -165,9 +166,10 @@ Module Derp_Me_Up_Captain
             Catch ex As Exception
                 MessageBox.Show(ex.Message & vbCrLf & "In prjSweeper.SubMain At Line " & Erl(), "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 logMessage(" Error: " & ex.Message & " In prjSweeper.SubMain At Line " & Erl())
-                ' inList is the position reached in the delete loop when the error happened.
+                ' inList is the position reached in the delete loop when the error happened; outside
+                ' the loop it names no file.
                 logMessage(" On File: " & inList & " Of " & DelFiles.Count)
-                logMessage(" File Name: " & DelFiles.Item(inList).ToString())
+                If inList >= 1 And inList <= DelFiles.Count Then logMessage(" File Name: " & DelFiles.Item(inList).ToString())
             End Try
         End If
 
@@ -281,6 +283,8 @@ Module Derp_Me_Up_Captain
             MessageBox.Show(ex.Message & vbCrLf & "in Sweeper.IsDirEmptyCheck At Line " & Erl(), "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
             logMessage(ex.Message & " in Sweeper.IsDirEmptyCheck At Line " & Erl() & ". Dir: " & CheckMe.Path)
+            ' A folder that could not be checked is not reported empty, so it is not deleted.
+            IsDirEmptyCheck = False
         End Try
     End Function
 

@@ -31,6 +31,8 @@ Module ExtraTools
         On Error GoTo ErrHandler
 
 100:    Dim BinFile As Integer = FreeFile()
+        ' Binary mode does not shorten an existing file, so an older one is removed first.
+        If IO.File.Exists(FileName) Then IO.File.Delete(FileName)
 102:    FileOpen(BinFile, FileName, OpenMode.Binary, OpenAccess.Write)
 
 
@@ -39,6 +41,7 @@ Module ExtraTools
         Exit Sub
 ErrHandler:
         MessageBox.Show(Err.Description & vbNewLine & "In ExtraTools.SaveFile At Line " & Erl(), "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Err.Raise(Err.Number, , Err.Description)
     End Sub
 
 
@@ -74,7 +77,8 @@ ErrHandler:
         On Error GoTo ErrHandler
 
 100:    Dim FileSrcArr() As Byte = ReadBinaryArray(Source)
-        Dim DestiArr(UBound(FileSrcArr)) As Byte
+        ' ReadBinaryArray's buffer holds one byte past the end of the file, which is not written.
+        Dim DestiArr(UBound(FileSrcArr) - 1) As Byte
         Dim TotalDiff, i As Long, CharLocal As Integer
         Dim FileLenght As Long, counter As Integer, PasswordPos As Long
         Dim pwChar As Char
@@ -117,11 +121,12 @@ ErrHandler:
 
     Public Function CheckDecryptType(ByVal Source As String) As DecryptType
         ' Check and return function to now wich decrypt version to be used.
-        Dim SourceStream As New StreamReader(Source)
+        Dim SourceStream As New StreamReader(Source, Encoding.GetEncoding(1252))
         Dim Readline As String
 
 
         Readline = SourceStream.ReadLine
+        SourceStream.Close()
 
         If InStr(Readline, "X" & ChrW(144) & ChrW(177) & ChrW(203) & ChrW(216) & ChrW(8249) & "K" & ChrW(190) & ChrW(198) & ChrW(223) & ChrW(222) & ChrW(177) & ChrW(164)) > 0 Then
             Return DecryptType.V1Decrypt

@@ -19,8 +19,13 @@ Public Module Manifest
         Return "FileName: " & Name & vbCrLf & "FileSize: " & Size & vbCrLf & "FileHash: " & Hash & vbCrLf & vbCrLf
     End Function
 
+    ''' <summary>A manifest's text before encryption, as decryptFile writes it into the temp folder.</summary>
+    Public Function PlainManifest(ByVal Title As String, ByVal ParamArray Entries() As String) As String
+        Return "#Tags" & vbCrLf & "Name=" & Title & vbCrLf & "Author=Tester" & vbCrLf & "Date=2026" & vbCrLf & "#Integrity" & vbCrLf & String.Concat(Entries)
+    End Function
+
     Public Sub WriteManifest(ByVal Run As SweeperRun, ByVal FileName As String, ByVal Title As String, ByVal ParamArray Entries() As String)
-        Dim Plain As Byte() = Encoding.UTF8.GetBytes("#Tags" & vbCrLf & "Name=" & Title & vbCrLf & "Author=Tester" & vbCrLf & "Date=2026" & vbCrLf & "#Integrity" & vbCrLf & String.Concat(Entries))
+        Dim Plain As Byte() = Encoding.UTF8.GetBytes(PlainManifest(Title, Entries))
         Dim Secret(Plain.Length - 1) As Byte
         For Index As Integer = 0 To Plain.Length - 1
             Secret(Index) = CByte((Plain(Index) + (AscW(PassWord((Index + 1) Mod PassWord.Length)) Xor &H11)) Mod 256)

@@ -19,8 +19,9 @@ Public Class ScanTests
         Run.Place("translations/extra.lng", "extra")
         WriteManifest(Run, "base.RTI", "Base", Entry(Run, "modules\m1\a.txt"), Entry(Run, "modules\m1\b.txt", Size:=99),
                       Entry(Run, "modules\m1\c.txt", Hash:=New String("a"c, 32)), Entry(Run, "modules\missing.txt", Size:=1, Hash:=New String("b"c, 32)))
-        ' The addon's title is UTF-8 read as ANSI, which decodeUTF8 mends: "Ã©" becomes "é".
-        WriteManifest(Run, "addon.RTI", "ADDON: Extra Ã©", Entry(Run, "modules\d.txt", Hash:=New String("c"c, 32)))
+        ' The addon's title is UTF-8 read as ANSI, which decodeUTF8 mends: "Ã©" becomes "é". Its
+        ' manifest ends without a line break.
+        WriteManifest(Run, "addon.RTI", "ADDON: Extra Ã©", Entry(Run, "modules\d.txt", Hash:=New String("c"c, 32)).TrimEnd())
         WriteManifest(Run, "good.RTI", "Good", Entry(Run, "translations\good.lng"))
     End Sub
 
@@ -33,6 +34,11 @@ Public Class ScanTests
             Run.Place("modules/Thumbs.db", "thumbs")
             Run.Place("modules/Custom Modules/mine.txt", "mine")
             WriteManifest(Run, "pack.RTI", "Pack", Entry(Run, "modules\m1\a.txt"), Entry(Run, "translations\de.lng"))
+            ' A run that was stopped left the decrypted manifest of an older pack, with one more
+            ' entry, in the temp folder; the new one replaces it whole.
+            Directory.CreateDirectory(Path.Combine(Run.TempDir, "#AutoPatcher_Temp#"))
+            File.WriteAllText(Path.Combine(Run.TempDir, "#AutoPatcher_Temp#", "pack.RTI"),
+                              PlainManifest("Pack", Entry(Run, "modules\m1\a.txt"), Entry(Run, "translations\de.lng"), Entry(Run, "modules\old.txt")))
             Run.Start("/quiet", "/test", "/verbose")
             Dim Log As String = Run.WaitForExit()
 
@@ -62,7 +68,8 @@ Public Class ScanTests
             Assert.Contains("UNOFFICIAL SIZE: File 'modules\m1\b.txt' (RTI:'base.RTI')" & vbLf & "                 Expected: 99 Got 5", Log)
             Assert.Contains("UNOFFICIAL MD5 HASH: - File 'modules\m1\c.txt' (RTI:'base.RTI')" & vbLf & "                       Expected: " & New String("A"c, 32) & " Got BF779E0933A882808585D19455CD7937", Log)
             Assert.Contains("UNOFFICIAL MISSING: File 'modules\missing.txt' (RTI:'base.RTI')", Log)
-            Assert.Contains("UNOFFICIAL MD5 HASH: - File 'modules\d.txt' (RTI:'addon.RTI')", Log)
+            ' Ordinal: a culture comparison passes over a NUL after the expected hash.
+            Assert.Contains("UNOFFICIAL MD5 HASH: - File 'modules\d.txt' (RTI:'addon.RTI')" & vbLf & "                       Expected: " & New String("C"c, 32) & " Got 63BCABF86A9A991864777C631C5B7617" & vbLf, Log, StringComparison.Ordinal)
             Assert.DoesNotContain("m1\a.txt'", Log)
             Assert.Contains("EXTRA FILE: '..\modules\m1\extra.txt", Log)
             Assert.Contains("EXTRA FILE: '..\translations\extra.lng", Log)
@@ -132,11 +139,32 @@ Public Class ScanTests
 
             Run.Place("modules/a.txt", "alpha")
             File.Delete(Path.Combine(Run.Folder, "bin/7za.exe"))
+            ' Without 7za.exe the scan stops, and a quiet run still ends by itself.
             Run.Start("/quiet", "/test")
-            ' Without 7za.exe the scan stops before the quiet close, so the window is closed here.
-            Log = Run.WaitForLog(" !! Please look into it.")
+            Log = Run.WaitForExit()
             Assert.Contains(" !! Can NOT find 7za.exe at: " & Run.Folder & "\bin\7za.exe", Log)
             Assert.DoesNotContain("Looking For RTI Files...", Log)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AManifestWhoseDecryptedCopyCannotBeWrittenIsReportedAsFailed()
+        Using Run As New SweeperRun()
+            Run.Place("modules/a.txt", "alpha")
+            WriteManifest(Run, "pack.RTI", "Pack", Entry(Run, "modules\a.txt"))
+            ' A folder stands where the decrypted copy goes.
+            Directory.CreateDirectory(Path.Combine(Run.TempDir, "#AutoPatcher_Temp#", "pack.RTI"))
+            Run.Start("/quiet", "/test")
+            ' Each error box is answered with OK until the scan is over.
+            Run.WaitUntil(Function()
+                              Dim Box As String = SweeperRun.Xdotool("search --onlyvisible --name ""^Application Error""").Trim()
+                              If Box <> "" Then Run.PressKeys(Box.Split(CChar(vbLf)).Last(), "Return")
+                              Return Run.Log().Contains("Files Scanned:")
+                          End Function, "The scan did not end.")
+            Dim Log As String = Run.WaitForExit()
+
+            Assert.Contains("Found RTI: pack.RTI" & vbLf & "Failed To Decrypt RTI File: " & Path.Combine(Run.Folder, "pack.RTI") & vbLf & "Done Looking For RTI Files.", Log)
+            Assert.Contains("Files Scanned: 0", Log)
         End Using
     End Sub
 
