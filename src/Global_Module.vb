@@ -722,10 +722,10 @@ Public Module Scripting
             Else
 
 
-                ' A Path_A under four characters is taken as a drive root such as "C:\", so "C:\"
-                ' and "x" give "C:\x". Longer paths always get a "\" inserted. Nothing or "" in
-                ' either argument returns Nothing.
-                If Path_A.Length < 4 Then
+                ' A Path_A under four characters that ends in "\" is taken as a drive root such as
+                ' "C:\", so "C:\" and "x" give "C:\x". Other paths always get a "\" inserted. Nothing
+                ' or "" in either argument returns Nothing.
+                If Path_A.Length < 4 And Right(Path_A, 1) = "\" Then
                     ThereIsADrive = True
                 End If
                 If (ThereIsADrive = True) Then

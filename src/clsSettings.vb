@@ -55,6 +55,7 @@ Friend Class clsSettings
 
             ' 		Get the values that we're looking for
 108:        strTesting = Trim$(ini.Text("General", "SweeperTesting"))
+            Testing = (strTesting = "1")
 
 110:        strFormWidth = Trim$(ini.Text("Form", "SweepFormWidth"))
 112:        strFormHeight = Trim$(ini.Text("Form", "SweepFormHeight"))
@@ -76,7 +77,7 @@ Friend Class clsSettings
             End If
         End If
 
-        bLoaded = True
+        bLoaded = fso.FileExists(IniPath)
 
         Exit Sub
 

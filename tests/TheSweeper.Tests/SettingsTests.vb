@@ -30,8 +30,9 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub ANonNumericWidthKeepsTheDefault()
-        Using Run As New SweeperRun()
+    Public Sub ANonNumericWidthKeepsTheDefaultBesideAShortFolderName()
+        ' The ini's name gets its separator after a folder path of up to three characters too.
+        Using Run As New SweeperRun("/sw")
             Dim Plain = StartAndMeasure(Run)
             Run.CloseWindow()
 

@@ -18,7 +18,9 @@ Public Class SweeperRun
     Public ReadOnly TempDir As String = Path.Combine(Root, "tmp")
     Private Runner As Process
 
-    Public Sub New()
+    ''' <param name="ReleaseFolder">The release folder, where it is not the run's own.</param>
+    Public Sub New(Optional ByVal ReleaseFolder As String = Nothing)
+        If ReleaseFolder IsNot Nothing Then Folder = ReleaseFolder
         Directory.CreateDirectory(TempDir)
         ' What a start in app/ itself left there (log, settings, switches) is not copied.
         For Each Source As String In Directory.GetFiles(AppFolder, "*", SearchOption.AllDirectories)
@@ -144,6 +146,7 @@ Public Class SweeperRun
         If Runner IsNot Nothing AndAlso Not Runner.HasExited Then Runner.Kill(True)
         Runner?.WaitForExit()
         Directory.Delete(Root, True)
+        If Not Folder.StartsWith(Root) Then Directory.Delete(Folder, True)
     End Sub
 
 End Class
