@@ -168,8 +168,8 @@ Private Function HashFile(ByRef inFile As String, ByRef outHash() As Byte) As In
     Dim hFileNumber As Short 'Current Hashed File
     Dim FileData() As Byte 'Current File
 
-    Dim hProvider As Integer 'Crypto Context Handle
-    Dim hHash As Integer 'Hash Object Handle
+    Dim hProvider As IntPtr 'Crypto Context Handle
+    Dim hHash As IntPtr 'Hash Object Handle
 
     HashFile = 0
 
@@ -250,11 +250,12 @@ Private Function HashFile(ByRef inFile As String, ByRef outHash() As Byte) As In
                 ' positive chunk size.
                 If CryptHashData(hHash, FileData, lngReQSize, 0) = 0 Then
 134:
-                    Err.Raise(2, strProc, "Can NOT Add this data to the hash")
 136:
                     CryptDestroyHash(hHash)
 138:
                     CryptReleaseContext(hProvider, 0)
+                    FileClose(hFileNumber)
+                    Err.Raise(2, strProc, "Can NOT Add this data to the hash")
 140:
                     Exit Function
                 End If
@@ -299,10 +300,11 @@ Private Function HashFile(ByRef inFile As String, ByRef outHash() As Byte) As In
 156:
             CryptReleaseContext(hProvider, 0)
         Else
-            Err.Raise(3, strProc, "Can NOT Create new MD5 hash")
 158:
             'We no longer need the context, so release it
             CryptReleaseContext(hProvider, 0)
+            FileClose(hFileNumber)
+            Err.Raise(3, strProc, "Can NOT Create new MD5 hash")
         End If
 160:
         FileClose(hFileNumber)

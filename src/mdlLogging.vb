@@ -39,8 +39,8 @@ Module mdlLogging
 
         Try
 110:        If logFile Is Nothing Then
+                logFile = New StreamWriter("c:\Sweeper.log", False)
                 whichFile = "c:\Sweeper.log"
-                logFile = New StreamWriter(whichFile, False)
                 frmSweep.LogTB.AppendText(vbCrLf & "c:\sweeper.log Created.")
             End If
             If Not logFile Is Nothing Then

@@ -153,8 +153,9 @@ Module mdlReleaseIntegrity
     ''' calling. After that line it reads FileName/FileSize/FileHash line triples into rtiEntries.
     ''' </summary>
     Private Sub indexRTIFile(ByRef WhichFile As Scripting.File)
+        Dim tempRtiFile As System.IO.StreamReader = Nothing
         Try
-            Dim tempRtiFile As System.IO.StreamReader, tempLine As String, tempName As String
+            Dim tempLine As String, tempName As String
             Dim tempHash As String, u As Integer, tempSize As Integer, tempTag As String, tempValue As String
             Dim myHandler() As String, lString As String
 
@@ -202,7 +203,7 @@ Module mdlReleaseIntegrity
                                 ' go after a "<br><br>" separator.
                                 Case "NOTES"
 160:                                If strEquals(Left(tempValue, Len("ADDON: ")), "ADDON: ") Then
-162:                                    releaseTags.releaseNotes = releaseTags.releaseNotes & "<br><br>" & tempValue
+162:                                    releaseTags.releaseNotes = releaseTags.releaseNotes & "<br><br>" & Right(tempValue, Len(tempValue) - Len("ADDON: "))
 164:                                    rtiOfficial(UBound(rtiOfficial)).notes = decodeUTF8(Right(tempValue, Len(tempValue) - Len("ADDON: ")))
                                     Else
 166:                                    releaseTags.releaseNotes = tempValue + "<br><br>" + releaseTags.releaseNotes
@@ -290,6 +291,7 @@ Module mdlReleaseIntegrity
             MessageBox.Show(caught.Message + vbCrLf + "In prjSweeper.indexRTIFile At Line " + Erl.ToString, "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Dim errMsg As String = (caught.Message + "In prjSweeper.indexRTIFile At Line " + Erl.ToString)
             logMessage(errMsg, False)
+            If tempRtiFile IsNot Nothing Then tempRtiFile.Close()
         End Try
     End Sub
 
