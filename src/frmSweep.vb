@@ -128,7 +128,6 @@ Public Class frmSweep
 
     MessageBox.Show("Error Detected In frmSweep.Load() At Line " & Erl() & ". Message: " & myE.Message, _
     "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-    Loading = False
 
     End Try
 End Sub
