@@ -11,11 +11,13 @@ Module Derp_Me_Up_Captain
 
         Dim inList As Integer
 
-        ' Another process with the same name makes this run do nothing beyond a log line.
+        ' Another process with the same name makes this run do nothing beyond a log line, and a
+        ' quiet one close.
         If PrevInstance() Then
             frmSweep.StartupTimer.Enabled = False
 
             logMessage("Sweeper is ALREADY running.")
+            If FLAG_Quiet Then frmSweep.Close()
         Else
             Try
 

@@ -50,8 +50,9 @@ Public Class frmSweep
         End If
 
         ' DeleteFolder raises an error for a folder that does not exist, hence the check; force
-        ' True also removes read-only files inside.
-        If FSO.FolderExists(FSOTemp.Path) Then FSO.DeleteFolder(FSOTemp.Path, True)
+        ' True also removes read-only files inside. A run that never set up its folders (a second
+        ' instance, or a close before the scan) has no temp folder.
+        If FSOTemp IsNot Nothing AndAlso FSO.FolderExists(FSOTemp.Path) Then FSO.DeleteFolder(FSOTemp.Path, True)
 
         logMessage("Sweeper Finsihed At " & Now, False)
 

@@ -89,10 +89,13 @@ Public Class AfterScanTests
             LayOutRelease(Second)
             First.Start("/test")
             First.WaitForLog("Files Scanned:")
-            Second.Start("/test")
-            Dim Log As String = Second.WaitForLog("Sweeper is ALREADY running.")
+            ' A quiet second run ends by itself.
+            Second.Start("/quiet", "/test")
+            Dim Log As String = Second.WaitForExit()
 
+            Assert.Contains("Sweeper is ALREADY running.", Log)
             Assert.DoesNotContain("Looking For RTI Files...", Log)
+            Assert.Matches("\nSweeper Finsihed At [^\n]+\n$", Log)
             Assert.False(Directory.Exists(Path.Combine(Second.TempDir, "#AutoPatcher_Temp#")))
         End Using
     End Sub
