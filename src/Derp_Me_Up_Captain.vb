@@ -11,8 +11,8 @@ Module Derp_Me_Up_Captain
 
         Dim inList As Integer
 
-        ' Another process with the same name makes this run do nothing beyond a log line, and a
-        ' quiet one close.
+        ' Another process with the same name makes this run do nothing beyond a log line; a quiet
+        ' run then closes.
         If PrevInstance() Then
             frmSweep.StartupTimer.Enabled = False
 
