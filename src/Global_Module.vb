@@ -265,7 +265,7 @@ Module mdlUnicode
         ' A code page of -1 means the current system ANSI code page.
         If cpg = -1 Then cpg = GetACP()
 
-        pst = Derp_Me_Up_Captain.StrPtr(st)
+        pst = mdlSweeper.StrPtr(st)
 
         ' With a zero output pointer and size this call only measures, returning the characters
         ' needed including the terminator.
@@ -281,7 +281,7 @@ Module mdlUnicode
         ' buffer length.
         Dim sRet As String = New String(System.Char.MinValue, lLen + 1)
 
-        pRet = Derp_Me_Up_Captain.StrPtr(sRet)
+        pRet = mdlSweeper.StrPtr(sRet)
         lRet = MultiByteToWideChar( _
         CodePage:=cpg, _
         dwFlags:=lFlags, _
@@ -305,7 +305,7 @@ Module mdlUnicode
         ' A code page of -1 means the current system ANSI code page.
         If (cpg = -1) Then cpg = GetACP()
 
-        pst = Derp_Me_Up_Captain.StrPtr(st)
+        pst = mdlSweeper.StrPtr(st)
 
         ' With a zero output pointer and size this call only measures, returning the bytes needed
         ' including the terminator.
@@ -321,7 +321,7 @@ Module mdlUnicode
 
         Dim sRet As String = New String(System.Char.MinValue, lLen + 1)
 
-        pRet = Derp_Me_Up_Captain.StrPtr(sRet)
+        pRet = mdlSweeper.StrPtr(sRet)
         lRet = WideCharToMultiByte( _
         CodePage:=cpg, _
         dwFlags:=lFlags, _

@@ -84,7 +84,7 @@ Module mdlReleaseIntegrity
             Dim getHash As New VB6.FixedLengthString(32)
 
 100:        getHash.Value = Space(32)
-102:        getHash.Value = HashModue.GetFileMD5HashCode(whichFile, 1024)
+102:        getHash.Value = HashModule.GetFileMD5HashCode(whichFile, 1024)
 
 104:        getMD5HashFromFile = UCase(getHash.Value)
 

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' GetFileMD5HashCode is the only public entry; everything else serves it.
 ''' </summary>
-Module HashModue
+Module HashModule
 
 
 #Region " MD5-Function "
@@ -89,7 +89,7 @@ Private Function AcquireDefaultContext() As IntPtr
     Return hProvider
 End Function
 
-Private Sub HasherFileer(ByRef inFile As String, ByRef outHash As Byte())
+Private Sub ManagedHashFile(ByRef inFile As String, ByRef outHash As Byte())
     Dim lngNumBytesHashed As Integer
     Dim temphash() As Byte
     Dim hFileNumber As Short

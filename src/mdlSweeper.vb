@@ -1,4 +1,4 @@
-Module Derp_Me_Up_Captain
+Module mdlSweeper
     Private Structure tagInitCommonControlsEx
         Dim lngSize As Integer
         Dim lngICC As Integer
