@@ -466,7 +466,6 @@ Namespace My
 End Namespace
 
 Public Module Scripting
-    Private RegThingy As Microsoft.Win32.RegistryKey
     ''' <summary>
     ''' Shared instance used by Folder, File and executeCommand.
     ''' </summary>
@@ -495,7 +494,7 @@ Public Module Scripting
         Public ReadOnly Property ParentFolder() As Scripting.Folder
             Get
                 If Path <> "" Then
-                    ParentFolder = New Scripting.Folder(FSO.GetParrentFolder(Path))
+                    ParentFolder = New Scripting.Folder(FSO.GetParentFolderName(Path))
                 Else
                     ParentFolder = Nothing
                 End If
@@ -544,18 +543,18 @@ Public Module Scripting
             Dim TheSubFiles As String()
             Dim Count As Integer
             Try
-100:            If (FSO.FolderExists((APath)) = True) Then
+100:            If (FSO.FolderExists(APath) = True) Then
 
                     ' Relative paths and forward slashes are normalised before the name is cut.
                     ' The Name is the text after the last "\" or "/": for "C:\Temp\Logs" InStrRev
                     ' gives 8 and Substring(8) gives "Logs". A root such as "C:\" gives an empty
                     ' Name.
-                    APath = System.IO.Path.GetFullPath((APath))
+                    APath = System.IO.Path.GetFullPath(APath)
 
                     ThePath = APath
-102:                Me.Drive = New Scripting.Drive((APath))
+102:                Me.Drive = New Scripting.Drive(APath)
 
-104:                DirSlash = Math.Max(InStrRev((APath), "\", , CompareMethod.Text), InStrRev((APath), "/"))
+104:                DirSlash = Math.Max(InStrRev(APath, "\", , CompareMethod.Text), InStrRev(APath, "/"))
 
 106:                TheName = ThePath.Substring(DirSlash)
 
@@ -589,7 +588,7 @@ Public Module Scripting
                 ' A zero length is never cached, so an empty file is re-read on every call. For a
                 ' File built from a missing path, Path is Nothing and FileInfo throws.
                 If Size_Int = 0 Then
-                    Dim MyFile As New System.IO.FileInfo((Path))
+                    Dim MyFile As New System.IO.FileInfo(Path)
                     Size_Int = MyFile.Length
                 End If
                 Return Size_Int
@@ -598,7 +597,7 @@ Public Module Scripting
         Public ReadOnly Property ParentFolder() As Scripting.Folder
             Get
                 If Path <> "" Then
-                    ParentFolder = New Scripting.Folder(FSO.GetParrentFolder(Path))
+                    ParentFolder = New Scripting.Folder(FSO.GetParentFolderName(Path))
                 Else
                     ParentFolder = Nothing
                 End If
@@ -611,8 +610,8 @@ Public Module Scripting
         ''' </summary>
         Sub New(ByVal APath As String)
             Dim DirSlash As Integer
-            If (IO.File.Exists((APath)) = True) Then
-                DirSlash = Math.Max(InStrRev((APath), "\"), InStrRev((APath), "/"))
+            If (IO.File.Exists(APath) = True) Then
+                DirSlash = Math.Max(InStrRev(APath, "\"), InStrRev(APath, "/"))
                 Name = APath.Substring(DirSlash)
                 Path = APath
             End If
@@ -629,9 +628,9 @@ Public Module Scripting
         ''' and Substring throws.
         ''' </summary>
         Sub New(ByVal APath As String)
-            Dim PaTtHSpRrIt() As String = Split((APath), "\")
-            DriveLetter = PaTtHSpRrIt(0).Substring(0, 1)
-            Path = PaTtHSpRrIt(0) & "\"
+            Dim PathParts() As String = Split(APath, "\")
+            DriveLetter = PathParts(0).Substring(0, 1)
+            Path = PathParts(0) & "\"
         End Sub
     End Class
 
@@ -708,10 +707,10 @@ Public Module Scripting
         ''' Keeps the trailing separator ("\" or "/"): "C:\Temp\a.txt" gives "C:\Temp\". A path with no separator
         ''' gives "".
         ''' </summary>
-        Function GetParrentFolder(ByVal Path As String) As String
+        Function GetParentFolderName(ByVal Path As String) As String
             Dim DirSlash As Integer = 0 'to get to which No in the array is the file located
             DirSlash = Math.Max(InStrRev(Path, "\", , CompareMethod.Text), InStrRev(Path, "/"))
-            GetParrentFolder = Path.Substring(0, DirSlash)
+            GetParentFolderName = Path.Substring(0, DirSlash)
         End Function
 
         Function BuildPath(ByVal Path_A As String, ByVal Path_B As String) As String
@@ -737,14 +736,13 @@ Public Module Scripting
         End Function
 
         Function GetAbsolutePathName(ByVal APath As String) As String
-            GetAbsolutePathName = System.IO.Path.GetFullPath((APath))
+            GetAbsolutePathName = System.IO.Path.GetFullPath(APath)
         End Function
 
         Function GetSpecialFolder(ByVal GetThis As Integer) As Scripting.Folder
             GetSpecialFolder = Nothing
-            Dim aBshlwApi As Microsoft.Win32.RegistryKey
 
-            Dim Firstly As Integer
+            Dim LastSlash As Integer
             Dim Folderx As String = " "
             Try
                 Select Case (GetThis)
@@ -754,8 +752,8 @@ Public Module Scripting
 100:                    Folderx = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
                         ' A host that reports no system folder gets the temp folder (as in case 2).
                         If Folderx = "" Then Folderx = My.Computer.FileSystem.SpecialDirectories.Temp
-102:                    Firstly = InStrRev(Folderx, "\", , CompareMethod.Text)
-104:                    If (Firstly > 0) Then Folderx = Folderx.Remove(Firstly - 1)
+102:                    LastSlash = InStrRev(Folderx, "\", , CompareMethod.Text)
+104:                    If (LastSlash > 0) Then Folderx = Folderx.Remove(LastSlash - 1)
 
                     Case 1 '-> System Directory
 106:                    Folderx = System.Environment.GetFolderPath(Environment.SpecialFolder.System)

@@ -95,7 +95,7 @@ Private Sub ManagedHashFile(ByRef inFile As String, ByRef outHash As Byte())
     Dim hFileNumber As Short
     hFileNumber = FreeFile()
     FileOpen(hFileNumber, inFile, OpenMode.Binary)
-    Dim FileData((mlngReadChunkSize) - 1) As Byte
+    Dim FileData(mlngReadChunkSize - 1) As Byte
     Dim hProvider As New IntPtr
     hProvider = AcquireDefaultContext() ' Acquire our default key context
     temphash = ManagedComputeHash(hProvider, FileData, lngNumBytesHashed)

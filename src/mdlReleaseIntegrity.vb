@@ -216,17 +216,17 @@ Module mdlReleaseIntegrity
 176:                                        rtiOfficial(UBound(rtiOfficial)).web = tempValue
 
                                         Else
-178:                                        releaseTags.releaseWebPage = ("http://" + tempValue)
+178:                                        releaseTags.releaseWebPage = "http://" + tempValue
 180:                                        rtiOfficial(UBound(rtiOfficial)).web = "http://" + tempValue
 
                                         End If
                                     Else
-182:                                    If strEquals((Left((Right(tempValue, Len(tempValue) - Len("ADDON: "))), (Len("HTTP://")))), "HTTP://") Then
-184:                                        releaseTags.releaseWebPage = (Right(tempValue, (Len(tempValue) - Len("ADDON: "))))
-186:                                        rtiOfficial(UBound(rtiOfficial)).web = (Right(tempValue, (Len(tempValue) - Len("ADDON: "))))
+182:                                    If strEquals(Left(Right(tempValue, Len(tempValue) - Len("ADDON: ")), Len("HTTP://")), "HTTP://") Then
+184:                                        releaseTags.releaseWebPage = Right(tempValue, Len(tempValue) - Len("ADDON: "))
+186:                                        rtiOfficial(UBound(rtiOfficial)).web = Right(tempValue, Len(tempValue) - Len("ADDON: "))
                                         Else
-188:                                        releaseTags.releaseWebPage = ("http://" & (Right(tempValue, (Len(tempValue) - Len("ADDON: ")))))
-190:                                        rtiOfficial(UBound(rtiOfficial)).web = ("http://" & (Right(tempValue, (Len(tempValue) - Len("ADDON: ")))))
+188:                                        releaseTags.releaseWebPage = "http://" & Right(tempValue, Len(tempValue) - Len("ADDON: "))
+190:                                        rtiOfficial(UBound(rtiOfficial)).web = "http://" & Right(tempValue, Len(tempValue) - Len("ADDON: "))
                                         End If
                                     End If
                                 ' An addon pack sets "ANY" rather than its own value.
