@@ -52,9 +52,9 @@ ErrHandler:
 
 
         ' Create a pointer to the file that is being read
-        Dim FileDestination As FileInfo = New FileInfo(Source)
-        Dim FileSrc As FileStream = FileDestination.OpenRead()
-        Dim Filelength As Integer = FileDestination.Length
+        Dim FileSrcInfo As FileInfo = New FileInfo(Source)
+        Dim FileSrc As FileStream = FileSrcInfo.OpenRead()
+        Dim Filelength As Integer = FileSrcInfo.Length
         ReDim buffer(Filelength)
 
         ' Start reading the data
@@ -80,26 +80,26 @@ ErrHandler:
         ' ReadBinaryArray's buffer holds one byte past the end of the file, which is not written.
         Dim DestiArr(UBound(FileSrcArr) - 1) As Byte
         Dim TotalDiff, i As Long, CharLocal As Integer
-        Dim FileLenght As Long, counter As Integer, PasswordPos As Long
+        Dim PasswordLength As Long, ByteValue As Integer, PasswordPos As Long
         Dim pwChar As Char
 
         ' Set the password length
-        FileLenght = Len(PassWord)
+        PasswordLength = Len(PassWord)
 
         ' Lets do it!!
 102:    For i = 1 To UBound(FileSrcArr)
-104:        PasswordPos = i Mod FileLenght
+104:        PasswordPos = i Mod PasswordLength
             pwChar = PassWord.Substring(CInt(PasswordPos), 1)
 106:        TotalDiff = AscB(pwChar) Xor &H11 ' XOR with hex 11
 
-            ' Counter is the result of substracting the original byte array with the total difference.
-108:        counter = FileSrcArr(i - 1) - TotalDiff
+            ' ByteValue is the result of substracting the original byte array with the total difference.
+108:        ByteValue = FileSrcArr(i - 1) - TotalDiff
 
             ' If we get a lower than 0 we checked how many chars it is missing to get to 255 and add them.
-            If counter < 0 Then
-110:            CharLocal = 256 - Math.Abs(counter)
+            If ByteValue < 0 Then
+110:            CharLocal = 256 - Math.Abs(ByteValue)
             Else
-112:            CharLocal = counter
+112:            CharLocal = ByteValue
             End If
 114:        DestiArr(i - 1) = CharLocal
         Next i
