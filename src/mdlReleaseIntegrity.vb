@@ -92,8 +92,7 @@ Module mdlReleaseIntegrity
             ' Erl is the last numbered label reached, so the labels in this function decide the
             ' line that is reported.
             MessageBox.Show(caught.Message + vbCrLf + "in getMD5HashFromFile At Line " + Erl.ToString, "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Dim errMsg As String = (caught.Message + "in getMD5HashFromFile At Line " + Erl.ToString)
-            logMessage(errMsg, False)
+            logMessage(caught.Message + "in getMD5HashFromFile At Line " + Erl.ToString, False)
         End Try
     End Function
     ''' <summary>
@@ -103,11 +102,10 @@ Module mdlReleaseIntegrity
     ''' </summary>
     Private Function checkFolderIntegrity(ByRef whichFolder As Scripting.Folder, ByVal RelativePath As String) As Boolean
         Try
-            Dim x, y As Integer, tempFile As Scripting.File, tempFolder As Scripting.Folder, T_Integrity As Boolean
-            Dim dString As String, lString As String
+            Dim y As Integer, tempFile As Scripting.File, tempFolder As Scripting.Folder, T_Integrity As Boolean
+            Dim dString As String
 
-100:        x = 0
-            T_Integrity = True
+100:        T_Integrity = True
             For i As Integer = 0 To whichFolder.File_Count - 1
                 dString = whichFolder.Files(i).Path
                 tempFile = New Scripting.File(dString)
@@ -121,8 +119,7 @@ Module mdlReleaseIntegrity
                             T_Integrity = False
                             ExtraFiles = True
                             ExtraFilesCount += 1
-106:                        lString = "EXTRA FILE: '..\" & RelativePath & tempFile.Name
-                            logMessage(lString, False)
+106:                        logMessage("EXTRA FILE: '..\" & RelativePath & tempFile.Name, False)
 108:                        dString = tempFile.Path
 110:                        DelFiles.Add(dString)
                         End If
@@ -142,8 +139,7 @@ Module mdlReleaseIntegrity
         Catch caught As Exception
             ' Returns False, so any error counts as failed integrity.
             MessageBox.Show(caught.Message + vbCrLf + "In prjSweeper.checkFolderIntegrity At Line " & Erl.ToString, "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Dim errMsg As String = (caught.Message + "In prjSweeper.checkFolderIntegrity At Line " + Erl.ToString)
-            logMessage(errMsg, False)
+            logMessage(caught.Message + "In prjSweeper.checkFolderIntegrity At Line " + Erl.ToString, False)
             checkFolderIntegrity = False
         End Try
     End Function
@@ -157,7 +153,7 @@ Module mdlReleaseIntegrity
         Try
             Dim tempLine As String, tempName As String
             Dim tempHash As String, u As Integer, tempSize As Integer, tempTag As String, tempValue As String
-            Dim myHandler() As String, lString As String
+            Dim myHandler() As String
 
 
 100:        If Scripting.FSO.FileExists(WhichFile.Path) Then
@@ -245,9 +241,8 @@ Module mdlReleaseIntegrity
                                 ' Unknown tags are logged only in verbose mode and are otherwise
                                 ' ignored.
                                 Case Else
-204:                                If logVerboseLvl > 0 Then
-                                        lString = ("Unsuppoted Command: " & tempLine)
-                                        logMessage(lString, False)
+204:                                If LogVerboseLvl > 0 Then
+                                        logMessage("Unsuppoted Command: " & tempLine, False)
                                     End If
                             End Select
                         End If
@@ -289,8 +284,7 @@ Module mdlReleaseIntegrity
             End If
         Catch caught As Exception
             MessageBox.Show(caught.Message + vbCrLf + "In prjSweeper.indexRTIFile At Line " + Erl.ToString, "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Dim errMsg As String = (caught.Message + "In prjSweeper.indexRTIFile At Line " + Erl.ToString)
-            logMessage(errMsg, False)
+            logMessage(caught.Message + "In prjSweeper.indexRTIFile At Line " + Erl.ToString, False)
             If tempRtiFile IsNot Nothing Then tempRtiFile.Close()
         End Try
     End Sub
@@ -303,7 +297,7 @@ Module mdlReleaseIntegrity
         Try
             Dim gotExtracted As Boolean, RtiProject As Integer
             Dim tempFile As Scripting.File, tempFilePath As String
-            Dim tempName() As String, tempFolder As Scripting.Folder, lString As String
+            Dim tempName() As String, tempFolder As Scripting.Folder
             ' Both arrays are reset so a repeated call does not keep entries from an earlier run.
             ReDim rtiEntries(0)
             tempName = Nothing
@@ -312,18 +306,16 @@ Module mdlReleaseIntegrity
             RtiProject = 0
 
 102:        ReDim rtiOfficial(0)
-            lString = ("Looking For RTI Files...")
-            logMessage(lString, False)
+            logMessage("Looking For RTI Files...", False)
             For i As Integer = 0 To tempFolder.File_Count - 1
 104:            tempFile = tempFolder.Files(i)
 106:            tempName = Split(tempFile.Name, ".")
 108:            If strEquals(tempName(UBound(tempName)), "RTIZ") Then
 110:                tempFilePath = FSOTemp.Path & "\" & tempName(0) & ".RTI"
 112:                gotExtracted = True
-114:                lString = ("Extracting RTI: " + tempFile.Name)
                     ' The archive is expected to hold the name before the first dot plus ".RTI".
                     ' For example, "pack.v2.rtiz" is looked for as "pack.RTI" in the temp folder.
-                    logMessage(lString, False)
+114:                logMessage("Extracting RTI: " + tempFile.Name, False)
 118:                executeCommand("""" + Scripting.FSO.GetAbsolutePathName(My.Application.Info.DirectoryPath & "\bin\7za.exe") + """ x """ + tempFile.Path + """ -o""" + FSOTemp.Path + """ -y")
                 End If
 120:            If strEquals(tempName(UBound(tempName)), "RTI") Then
@@ -331,14 +323,12 @@ Module mdlReleaseIntegrity
 124:                If Scripting.FSO.FileExists(tempFile.Path) Then
                         gotExtracted = True
                     Else
-                        lString = ("Failed to Unzip File: " & tempFilePath)
-                        logMessage(lString, False)
+                        logMessage("Failed to Unzip File: " & tempFilePath, False)
                         gotExtracted = False
                     End If
                 End If
 126:            If gotExtracted Then
-128:                lString = ("Found RTI: " + tempFile.Name)
-                    logMessage(lString, False)
+128:                logMessage("Found RTI: " + tempFile.Name, False)
 130:                gotExtracted = False
 132:                RtiProject += 1
                     ' The slot is reserved before decrypting because indexRTIFile writes into the
@@ -361,24 +351,20 @@ Module mdlReleaseIntegrity
                         ' index.
                         releaseTags.numberOfPacks -= 1
                         RtiProject -= 1
-                        lString = ("Failed To Decrypt RTI File: " & tempFilePath)
-                        logMessage(lString, False)
+                        logMessage("Failed To Decrypt RTI File: " & tempFilePath, False)
                     End If
 
                 End If
 
             Next
-148:        lString = "Done Looking For RTI Files."
-            logMessage(lString, False)
+148:        logMessage("Done Looking For RTI Files.", False)
 
             ' Only packs that were decrypted are counted.
             indexRTIFiles = RtiProject
         Catch caught As Exception
             MessageBox.Show(caught.Message + vbCrLf + "In prjSweeper.indexRTIFiles At Line " & Erl.ToString, "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Dim errMsg As String = ("")
-            logMessage(errMsg, False)
-            errMsg = (caught.Message + "In prjSweeper.indexRTIFiles At Line " + Erl.ToString)
-            logMessage(errMsg, False)
+            logMessage("", False)
+            logMessage(caught.Message + "In prjSweeper.indexRTIFiles At Line " + Erl.ToString, False)
         End Try
 
     End Function
@@ -396,7 +382,7 @@ Module mdlReleaseIntegrity
                 Dim foundRti As Boolean
                 foundRti = True
                 logMessage("Performing Checks...", False)
-                Dim absence As Boolean, errMsg As String
+                Dim absence As Boolean
                 ' Adds one count per entry, since index 0 is empty.
                 FileCount += UBound(rtiEntries)
 
@@ -421,15 +407,13 @@ Module mdlReleaseIntegrity
 114:
 115:                    If Not (FLAG_Skip_Size Or FLAG_Fast) Then
                             temp_Size = CInt(Scripting.FSO.GetFile(FSOAPDir.Path & "\" & rtiEntries(i).name).Size)
-116:                        If Not (temp_Size = CInt(rtiEntries(i).Size)) Then
+116:                        If Not (temp_Size = rtiEntries(i).Size) Then
 118:                            UnOfficialFile = True
                                 SizeMissMatch = True
                                 SizeMissMatchCount += 1
-120:                            If logVerboseLvl > 0 Then
-                                    errMsg = ("UNOFFICIAL SIZE: File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')")
-                                    logMessage(errMsg, False)
-                                    errMsg = ("                 Expected: " & CStr(rtiEntries(i).Size) & " Got " & CStr(temp_Size))
-                                    logMessage(errMsg, False)
+120:                            If LogVerboseLvl > 0 Then
+                                    logMessage("UNOFFICIAL SIZE: File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')", False)
+                                    logMessage("                 Expected: " & CStr(rtiEntries(i).Size) & " Got " & CStr(temp_Size), False)
                                 End If
                             End If
                         End If
@@ -442,11 +426,9 @@ Module mdlReleaseIntegrity
 126:                            UnOfficialFile = True
                                 MD5MissMatch = True
                                 MD5MissMatchCount += 1
-128:                            If logVerboseLvl > 0 Then
-                                    errMsg = ("UNOFFICIAL MD5 HASH: - File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')")
-                                    logMessage(errMsg, False)
-                                    errMsg = ("                       Expected: " & UCase(rtiEntries(i).Hash) & " Got " & temp_Hash)
-                                    logMessage(errMsg, False)
+128:                            If LogVerboseLvl > 0 Then
+                                    logMessage("UNOFFICIAL MD5 HASH: - File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')", False)
+                                    logMessage("                       Expected: " & UCase(rtiEntries(i).Hash) & " Got " & temp_Hash, False)
                                 End If
                             End If
                         End If
@@ -467,9 +449,8 @@ Module mdlReleaseIntegrity
                         foundRti = False
                         MissingFiles = True
                         MissingFilesCount += 1
-142:                    If logVerboseLvl > 0 Then
-                            errMsg = ("UNOFFICIAL MISSING: File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')")
-                            logMessage(errMsg, False)
+142:                    If LogVerboseLvl > 0 Then
+                            logMessage("UNOFFICIAL MISSING: File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')", False)
                         End If
 144:                    If UBound(rtiOfficial) > 0 Then
 146:                        For rof As Integer = 1 To UBound(rtiOfficial)
@@ -487,12 +468,9 @@ Module mdlReleaseIntegrity
                 If UBound(rtiOfficial) > 0 Then
 154:                For i As Integer = 1 To UBound(rtiOfficial)
 158:                    If Not rtiOfficial(i).official Then
-                            errMsg = ("")
-                            logMessage(errMsg, False)
-                            errMsg = ("The Script '" & rtiOfficial(i).title & "' Is In UnOfficial Status. If You Do Not See Why Above And Want To Know Why,")
-                            logMessage(errMsg, False)
-                            errMsg = ("        Run Sweeper.exe with /verbose CommandLine")
-                            logMessage(errMsg, False)
+                            logMessage("", False)
+                            logMessage("The Script '" & rtiOfficial(i).title & "' Is In UnOfficial Status. If You Do Not See Why Above And Want To Know Why,", False)
+                            logMessage("        Run Sweeper.exe with /verbose CommandLine", False)
                         End If
                     Next
                 End If
@@ -527,10 +505,8 @@ Module mdlReleaseIntegrity
         Catch caught As Exception
             ' On an exception the function returns False.
             MessageBox.Show(caught.Message + vbCrLf + "In prjSweeper.IsReleaseOfficial At Line " + Erl.ToString, "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Dim errMsg As String = ("")
-            logMessage(errMsg, False)
-            errMsg = (caught.Message + "In prjSweeper.IsReleaseOfficial At Line " + Erl.ToString)
-            logMessage(errMsg, False)
+            logMessage("", False)
+            logMessage(caught.Message + "In prjSweeper.IsReleaseOfficial At Line " + Erl.ToString, False)
         End Try
 
     End Function
