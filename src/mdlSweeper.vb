@@ -67,16 +67,16 @@ Module mdlSweeper
                     '**************************
 122:                If DelFiles.Count > 0 Then
 
-                        Dim Response As Short
+                        Dim Response As MsgBoxResult
 
 124:                    If Not FLAG_Quiet Then
 125:                        If Not FLAG_Testing Then
 126:                            Response = MsgBox("Are You Sure You Want To Delete Files?", MsgBoxStyle.YesNo, "DELETE")
 
-128:                            If Response = 6 Then
-                                    ' MsgBox returns 6 for Yes. Files are deleted only when the
-                                    ' window is shown, test mode is off and the user answers Yes.
-                                    ' Quiet and test runs skip the loop entirely.
+128:                            If Response = MsgBoxResult.Yes Then
+                                    ' Files are deleted only when the window is shown, test
+                                    ' mode is off and the user answers Yes. Quiet and test runs
+                                    ' skip the loop entirely.
                                     bOfficial = True
                                 Else
                                     bOfficial = False
@@ -189,7 +189,6 @@ Module mdlSweeper
         Try
 
             Dim FSO As New Scripting.FileSystemObject
-            FSO = New Scripting.FileSystemObject
 
 104:        FSOAPDir = FSO.GetFolder(My.Application.Info.DirectoryPath)
 
@@ -205,8 +204,7 @@ Module mdlSweeper
 
         Catch ex As Exception
             MessageBox.Show(ex.Message & vbCrLf & "in initFolders At Line " & Erl(), "Application Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Dim tString As String = ex.Message & "In prjSweeper.initFolders At Line " & Erl()
-            logMessage(tString)
+            logMessage(ex.Message & "In prjSweeper.initFolders At Line " & Erl())
             ' A setup failure closes the main form.
             frmSweep.Close()
         End Try
@@ -233,20 +231,17 @@ Module mdlSweeper
 
         Dim ThisFolder As Scripting.Folder
         Dim subFolder As String
-        Dim TempLen As String
+        Dim TempLen As Integer
         Dim index As Integer
 
-
-        Dim foldercount As Integer
 
         IsDirEmptyCheck = True
 
         Try
-100:        foldercount = CheckMe.Folder_Count - 1
             ' One past the application path keeps the leading backslash. With an application
             ' folder of "C:\AP" (5 characters), TempLen is 6, and "C:\AP\modules\x" is logged as
             ' "..\modules\x".
-            TempLen = Len(My.Application.Info.DirectoryPath) + 1
+100:        TempLen = Len(My.Application.Info.DirectoryPath) + 1
 
             For index = 0 To CheckMe.Folder_Count - 1
                 subFolder = CheckMe.SubFolders(index)
@@ -296,7 +291,7 @@ Module mdlSweeper
         hObj = System.Runtime.InteropServices.GCHandle.Alloc(TheString, System.Runtime.InteropServices.GCHandleType.Pinned)
         ret = hObj.AddrOfPinnedObject
         Console.WriteLine(ret.ToString)
-        StrPtr = ret.ToString
+        StrPtr = ret
         hObj.Free()
     End Function
 
