@@ -20,7 +20,7 @@ Module GlobalVariables
   Public FSOTemp As Scripting.Folder 'Holds The Current temp Folder
   Public FSOWindows As Scripting.Folder 'Holds The Current Windows Folder
   Public FSOAPDir As Scripting.Folder 'Holds The Current Program Folder
-  Public TempFile As Scripting.File 'Holds A Temp USer Recreated .ini File
+  Public TempFile As Scripting.File 'Holds The File Being Deleted
     Public TempFolder As Scripting.Folder
     Public DelFiles As New Collection 'Collection Files To Delete
     Public ExtraFiles As Boolean 'Boolean Flag To Tell The Code If Extra Files Were Located During Sweeper

@@ -342,12 +342,7 @@ Module mdlUnicode
     ''' Returns cnvUni after an ANSI-to-UTF-8 round trip. Returns Nothing for empty input.
     ''' </summary>
     Public Function decodeUTF8(ByVal cnvUni As String) As String
-        ' bitwise converts '%AB%CD%EF' to unicode character
-
-        Dim convBreak As Integer, _
-        lenFlags As Double, _
-        convBuff As Integer, _
-        ansiString As String
+        Dim ansiString As String
 
         Dim decodedString As String = Nothing
 

@@ -108,13 +108,13 @@ Private Function ManagedComputeHash(ByVal in_hProvider As IntPtr, _
                               ByVal inDataToHash() As Byte, ByRef out_NumHashBytes As Integer) As Byte()
     ' result(MAX_HASH) has indexes 0 to 32, 33 bytes, more than the 16 an MD5 value needs.
     Dim result(MAX_HASH) As Byte
-    out_NumHashBytes = Convert.ToInt32(MAX_HASH)
+    out_NumHashBytes = MAX_HASH
     Dim hHash As New IntPtr
     Try
 100:
         'Step 3.  Create a hash object to hold the hash we will need to create
         If CryptCreateHash(in_hProvider, CALG_MD5, IntPtr.Zero, _
-            Convert.ToUInt32(0), hHash) = False Then
+            0, hHash) = False Then
             Throw New Exception("Could Not Create a Hash Object!")
         End If
 
@@ -124,7 +124,7 @@ Private Function ManagedComputeHash(ByVal in_hProvider As IntPtr, _
         'decided to hash, then you can just call CryptHashData once to add all the data
         'to the hash.
 200:
-        If CryptHashData(hHash, inDataToHash, inDataToHash.Length, Convert.ToUInt32(0)) = False Then
+        If CryptHashData(hHash, inDataToHash, inDataToHash.Length, 0) = False Then
             Throw New Exception("Failure while hashing password bytes!")
         End If
 
@@ -133,7 +133,7 @@ Private Function ManagedComputeHash(ByVal in_hProvider As IntPtr, _
         'enough to hold the hash value being requested, otherwise there will be a 
         'buffer overwrite error (which is very dangerous).
 300:
-        If CryptGetHashParam(hHash, HP_HASHVAL, result, out_NumHashBytes, Convert.ToUInt32(0)) = False Then
+        If CryptGetHashParam(hHash, HP_HASHVAL, result, out_NumHashBytes, 0) = False Then
             Throw New Exception("Failure when retireveing hash bytes with CryptGetHashParam")
         End If
 
@@ -201,12 +201,12 @@ Private Function HashFile(ByRef inFile As String, ByRef outHash() As Byte) As In
         'In this example, we are just creating one context for the purposes of the
         'demonstration.
 110:
-        If CryptAcquireContext(hProvider, "", MS_DEF_PROV, 1, 0) = False Then
+        If CryptAcquireContext(hProvider, "", MS_DEF_PROV, PROV_RSA_FULL, 0) = False Then
             'Since we did not specify CRYPT_NEWKEYSET, we will assume that failure
             'means that the key container does not yet exist.  Therefore, try again to
             'acquire the context, this time creating the new keyset!
 112:
-            If CryptAcquireContext(hProvider, Nothing, MS_DEF_PROV, 1, CRYPT_NEWKEYSET) = False Then
+            If CryptAcquireContext(hProvider, Nothing, MS_DEF_PROV, PROV_RSA_FULL, CRYPT_NEWKEYSET) = False Then
 114:
                 FileClose(hFileNumber)
 116:

@@ -60,9 +60,7 @@ Friend Class clsINIFile
         '------------------------------------------------------------------------------------------
 
         Get
-            Dim hex_result As Integer
-            hex_result = GetPrivateProfileInt(sSection_, sKey_, -1, sFile)
-            Data = hex_result
+            Data = GetPrivateProfileInt(sSection_, sKey_, -1, sFile)
         End Get
 
         Set(ByVal Value As Short)

@@ -79,7 +79,7 @@ Module mdlCommandline
 146:                If Len(sCommand(inCommand)) > 0 And sCommand(inCommand) <> " " Then
 
 148:                    If Len(COMMANDLINE) = 0 Then
-150:                        COMMANDLINE = Mid(sCommand(inCommand), 1)
+150:                        COMMANDLINE = sCommand(inCommand)
                         Else
 152:                        COMMANDLINE = COMMANDLINE & " " & sCommand(inCommand)
                         End If

@@ -22,8 +22,6 @@ Module mdlLogging
     ''' </summary>
     Sub initLogging(ByRef whichFile As String)
 
-        Dim FSO As New Scripting.FileSystemObject
-
         Try
 100:        logFile = New StreamWriter(whichFile, False)
         Catch ex As IOException
