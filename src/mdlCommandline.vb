@@ -143,8 +143,8 @@ Module mdlCommandline
 
                         Case "DEBUG"
                             ' Compares the level's numeric value, so this applies only while it is
-                            ' 2 or lower.
-                            If LogVerboseLvl <= 2 Then LogVerboseLvl = Verbosity.DebugOnly
+                            ' DebugOnly or lower.
+                            If LogVerboseLvl <= Verbosity.DebugOnly Then LogVerboseLvl = Verbosity.DebugOnly
 
                         Case "FAST"
                             FLAG_Fast = True
@@ -167,7 +167,7 @@ Module mdlCommandline
                 End If
             Next
 186:        If Len(COMMANDLINE) > 0 Then
-188:            If LogVerboseLvl >= 1 Then
+188:            If LogVerboseLvl >= Verbosity.Verbose Then
 190:                logMessage("Sweeper is running with the following arguments: " & COMMANDLINE)
                 End If
             End If

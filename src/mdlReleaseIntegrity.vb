@@ -153,7 +153,7 @@ Module mdlReleaseIntegrity
         Try
             Dim tempLine As String, tempName As String
             Dim tempHash As String, u As Integer, tempSize As Integer, tempTag As String, tempValue As String
-            Dim myHandler() As String
+            Dim nameParts() As String
 
 
 100:        If Scripting.FSO.FileExists(WhichFile.Path) Then
@@ -241,7 +241,7 @@ Module mdlReleaseIntegrity
                                 ' Unknown tags are logged only in verbose mode and are otherwise
                                 ' ignored.
                                 Case Else
-204:                                If LogVerboseLvl > 0 Then
+204:                                If LogVerboseLvl > Verbosity.All Then
                                         logMessage("Unsuppoted Command: " & tempLine, False)
                                     End If
                             End Select
@@ -267,9 +267,9 @@ Module mdlReleaseIntegrity
 222:                    tempSize = CInt(Val(Right(tempValue, (Len(tempValue) - Len("FileSize: ")))))
 224:                    tempHash = tempRtiFile.ReadLine
 226:                    tempHash = Right(tempHash, (Len(tempHash) - Len("FileHash: ")))
-228:                    myHandler = Split(tempName, "\")
+228:                    nameParts = Split(tempName, "\")
                         ' New entries go after the last one, so the first entry lands at index 1.
-                        If Not strEquals(myHandler(UBound(myHandler)), "THUMBS.DB") Then
+                        If Not strEquals(nameParts(UBound(nameParts)), "THUMBS.DB") Then
 230:                        u = UBound(rtiEntries) + 1
 232:                        ReDim Preserve rtiEntries(u)
 234:                        rtiEntries(u).name = tempName
@@ -411,7 +411,7 @@ Module mdlReleaseIntegrity
 118:                            UnOfficialFile = True
                                 SizeMissMatch = True
                                 SizeMissMatchCount += 1
-120:                            If LogVerboseLvl > 0 Then
+120:                            If LogVerboseLvl > Verbosity.All Then
                                     logMessage("UNOFFICIAL SIZE: File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')", False)
                                     logMessage("                 Expected: " & CStr(rtiEntries(i).Size) & " Got " & CStr(temp_Size), False)
                                 End If
@@ -426,7 +426,7 @@ Module mdlReleaseIntegrity
 126:                            UnOfficialFile = True
                                 MD5MissMatch = True
                                 MD5MissMatchCount += 1
-128:                            If LogVerboseLvl > 0 Then
+128:                            If LogVerboseLvl > Verbosity.All Then
                                     logMessage("UNOFFICIAL MD5 HASH: - File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')", False)
                                     logMessage("                       Expected: " & UCase(rtiEntries(i).Hash) & " Got " & temp_Hash, False)
                                 End If
@@ -449,7 +449,7 @@ Module mdlReleaseIntegrity
                         foundRti = False
                         MissingFiles = True
                         MissingFilesCount += 1
-142:                    If LogVerboseLvl > 0 Then
+142:                    If LogVerboseLvl > Verbosity.All Then
                             logMessage("UNOFFICIAL MISSING: File '" & rtiEntries(i).name & "' (RTI:'" & rtiEntries(i).rti & "')", False)
                         End If
 144:                    If UBound(rtiOfficial) > 0 Then
